@@ -124,7 +124,7 @@ Public Class AcScriptObjects_GIS_ShpExport_Line
                 pTrans = AcadDoc.Database.TransactionManager.StartTransaction()
 
                 '-- dataset with lines
-                Dim pDatasetLines As New TORTERIOGisDataset("", TORTERIOGisDataset.GisType.Pl, TORTERIOGisDataset.GisSubType.LN)
+                Dim pDatasetLines As New TORTERIOGisDataset("", TORTERIOGisDataset.GisType.Line, TORTERIOGisDataset.GisSubType.LN)
                 Dim pAllLines As New List(Of Teigha.DatabaseServices.Curve)
 
                 '-- get all dataset-lines

@@ -124,7 +124,7 @@ Imports System.Drawing.Design
                 pDWGLock = AcadDoc.LockDocument
                 pTrans = AcadDoc.Database.TransactionManager.StartTransaction()
 
-                Dim pGisDataset As New TORTERIOGisDataset("", TORTERIOGisDataset.GisType.POINTS, TORTERIOGisDataset.GisSubType.EMPTY)
+                Dim pGisDataset As New TORTERIOGisDataset("", TORTERIOGisDataset.GisType.Point, TORTERIOGisDataset.GisSubType.None)
 
                 ' The layer setting uses ';' as separator, but the selection helpers get a
                 ' comma list. For example, "A;B*" becomes "A,B*".
@@ -166,7 +166,7 @@ Imports System.Drawing.Design
                             myDestFilename = myDestFilename & ".shp"
                         End If
 
-                        myDestFilename = GISGlobals.convertFileName(pDestFileName, AcadDoc.Database, TORTERIOTools.TORTERIOMessaging.MsgTypes.ALL)
+                        myDestFilename = GISGlobals.convertFileName(myDestFilename, AcadDoc.Database, TORTERIOTools.TORTERIOMessaging.MsgTypes.ALL)
 
                         ' An empty converted name counts as no usable destination. It is
                         ' reported and the transaction is not committed.

@@ -136,7 +136,7 @@ Imports Bricscad.EditorInput
                     '
                     TrAct = db.TransactionManager.StartTransaction()
                     '
-                    Dim dsDest As New TORTERIO.TORTERIOGisDataset("", TORTERIOGisDataset.GisType.MPolygon, TORTERIOGisDataset.GisSubType.None)
+                    Dim dsDest As New TORTERIO.TORTERIOGisDataset("", TORTERIOGisDataset.GisType.Polygon, TORTERIOGisDataset.GisSubType.None)
                     '
                     Dim iPolygons As New List(Of MPolygon)
                     '

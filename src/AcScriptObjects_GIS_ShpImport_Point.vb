@@ -143,7 +143,7 @@ Imports TORTERIO.TORTERIOTools.TORTERIOMessaging
                     ' The drawing database is passed so the configured name can be resolved
                     ' relative to the drawing. For example, <<DrawingName>>.SHP becomes the
                     ' drawing's own name with .SHP, per the SourceFileName description.
-                    fileNameToImportFrom = GISGlobals.convertFileName(fileNameToImportFrom, AcadDoc.Database)
+                    fileNameToImportFrom = GISGlobals.convertFileName(fileNameToImportFrom, AcadDoc.Database, MsgTypes.Automatic)
                     ' The extension test is case-insensitive through ToUpper. The file must also
                     ' exist at this point, because the setter only warns.
                     If Not String.IsNullOrEmpty(fileNameToImportFrom) AndAlso fileNameToImportFrom.ToUpper.EndsWith(".SHP") AndAlso My.Computer.FileSystem.FileExists(fileNameToImportFrom) Then
