@@ -87,10 +87,12 @@ Public Module TestKit
     End Function
 
     Function ReadShp(file As String) As NetTopologySuite.Features.Feature()
-        Return NetTopologySuite.IO.Esri.Shapefile.ReadAllFeatures(file)
+        Using shp As IO.Stream = IO.File.OpenRead(file), dbf As IO.Stream = IO.File.OpenRead(IO.Path.ChangeExtension(file, ".dbf"))
+            Return NetTopologySuite.IO.Esri.Shapefile.ReadAllFeatures(shp, dbf)
+        End Using
     End Function
 
-    ''' <summary>Writes a shapefile of geometries with attributes given as name, value, name, value ... per feature.</summary>
+    ''' <summary>Writes a shapefile, under exactly the given name, of geometries with attributes given as name, value, name, value ... per feature.</summary>
     Sub WriteShp(file As String, ParamArray features As Tuple(Of NetTopologySuite.Geometries.Geometry, Object())())
         Dim list As New List(Of NetTopologySuite.Features.IFeature)
         For Each f In features
@@ -100,11 +102,13 @@ Public Module TestKit
             Next
             list.Add(New NetTopologySuite.Features.Feature(f.Item1, table))
         Next
-        NetTopologySuite.IO.Esri.Shapefile.WriteAllFeatures(list, file)
+        Using shp As IO.Stream = IO.File.Create(file), shx As IO.Stream = IO.File.Create(IO.Path.ChangeExtension(file, ".shx")), dbf As IO.Stream = IO.File.Create(IO.Path.ChangeExtension(file, ".dbf"))
+            NetTopologySuite.IO.Esri.Shapefile.WriteAllFeatures(list, shp, shx, dbf, Nothing, Nothing, Nothing)
+        End Using
     End Sub
 
     Function Feature(wkt As String, ParamArray attributes As Object()) As Tuple(Of NetTopologySuite.Geometries.Geometry, Object())
-        Return Tuple.Create(New NetTopologySuite.IO.WKTReader().Read(wkt), attributes)
+        Return Tuple.Create(New NetTopologySuite.IO.WKTReader() With {.IsOldNtsCoordinateSyntaxAllowed = False}.Read(wkt), attributes)
     End Function
 
     ''' <summary>Answers the newest window, once one is shown, with the action.</summary>

@@ -196,7 +196,12 @@ Namespace TORTERIO
                         If Not rec.Attributes.Exists(f) Then rec.Attributes.Add(f, "")
                     Next
                 Next
-                Shapefile.WriteAllFeatures(pRecords, FileName, If(String.IsNullOrEmpty(PrjContent), Nothing, PrjContent))
+                ' The .shp keeps its name as given, the files beside it take lower-case extensions.
+                Using shp As IO.Stream = IO.File.Create(FileName), shx As IO.Stream = IO.File.Create(IO.Path.ChangeExtension(FileName, ".shx")),
+                      dbf As IO.Stream = IO.File.Create(IO.Path.ChangeExtension(FileName, ".dbf")),
+                      prj As IO.Stream = If(String.IsNullOrEmpty(PrjContent), Nothing, IO.File.Create(IO.Path.ChangeExtension(FileName, ".prj")))
+                    Shapefile.WriteAllFeatures(pRecords, shp, shx, dbf, prj, If(String.IsNullOrEmpty(PrjContent), Nothing, PrjContent), Nothing)
+                End Using
                 If ReportResult Then TORTERIOMessaging.MessageAdd2(pRecords.Count & " records written to " & FileName)
                 Return True
             Catch ex As Exception
@@ -210,27 +215,32 @@ Namespace TORTERIO
         ''' <summary>The records and fields of a shapefile; Nothing, with a message, when it can't be read.</summary>
         Public Shared Function getDatasetFromSHP(ByVal FileName As String, ByVal ReportResult As Boolean) As TORTERIOGisDataset
             Try
-                Dim geomType As GisType
-                Select Case Shapefile.GetShapeType(FileName)
-                    Case ShapeType.Point, ShapeType.PointM, ShapeType.PointZM, ShapeType.MultiPoint, ShapeType.MultiPointM, ShapeType.MultiPointZM
-                        geomType = GisType.Point
-                    Case ShapeType.PolyLine, ShapeType.PolyLineM, ShapeType.PolyLineZM
-                        geomType = GisType.Line
-                    Case Else
-                        geomType = GisType.Polygon
-                End Select
-                Dim res As New TORTERIOGisDataset(IO.Path.GetFileNameWithoutExtension(FileName), geomType, GisSubType.None)
-                Using reader As Shapefiles.Readers.ShapefileReader = Shapefile.OpenRead(FileName)
-                    For Each f As Dbf.Fields.DbfField In reader.Fields
-                        res.pFields.Add(f.Name)
-                    Next
-                    While reader.Read(Nothing)
-                        Dim table As New AttributesTable
+                Dim dbfName As String = IO.Path.ChangeExtension(FileName, ".dbf")
+                If Not IO.File.Exists(dbfName) Then dbfName = IO.Path.ChangeExtension(FileName, ".DBF")
+                Dim res As TORTERIOGisDataset
+                Using shp As IO.Stream = IO.File.OpenRead(FileName), dbf As IO.Stream = IO.File.OpenRead(dbfName)
+                    Using reader As Shapefiles.Readers.ShapefileReader = Shapefile.OpenRead(shp, dbf)
+                        Dim geomType As GisType
+                        Select Case reader.ShapeType
+                            Case ShapeType.Point, ShapeType.PointM, ShapeType.PointZM, ShapeType.MultiPoint, ShapeType.MultiPointM, ShapeType.MultiPointZM
+                                geomType = GisType.Point
+                            Case ShapeType.PolyLine, ShapeType.PolyLineM, ShapeType.PolyLineZM
+                                geomType = GisType.Line
+                            Case Else
+                                geomType = GisType.Polygon
+                        End Select
+                        res = New TORTERIOGisDataset(IO.Path.GetFileNameWithoutExtension(FileName), geomType, GisSubType.None)
                         For Each f As Dbf.Fields.DbfField In reader.Fields
-                            table.Add(f.Name, f.Value)
+                            res.pFields.Add(f.Name)
                         Next
-                        res.pRecords.Add(New Feature(reader.Geometry, table))
-                    End While
+                        While reader.Read()
+                            Dim table As New AttributesTable
+                            For Each f As Dbf.Fields.DbfField In reader.Fields
+                                table.Add(f.Name, f.Value)
+                            Next
+                            res.pRecords.Add(New Feature(reader.Geometry, table))
+                        End While
+                    End Using
                 End Using
                 If ReportResult Then TORTERIOMessaging.MessageAdd2(res.Count & " records read from " & FileName)
                 Return res
