@@ -11,7 +11,7 @@ Public Class EckToTfwTests
         IO.File.WriteAllText(IO.Path.Combine(dir, "site.ECK"), "0 0 500000.0 5200000.0" & vbCrLf & "4000 0 501000.0 5200000.0" & vbCrLf & "4000 4000 501000.0 5199000.0" & vbCrLf & "0 4000 500000.0 5199000.0" & vbCrLf)
         PickFiles(IO.Path.Combine(dir, "site.ECK"))
         Dim result As Boolean
-        Dim output As String = CommandLine(Sub() result = New ActiveECKtoTFW().executeFunction(Bricscad.ApplicationServices.Application.DocumentManager.MdiActiveDocument))
+        Dim output As String = Run(New ActiveECKtoTFW(), result)
 
         Assert.True(result)
         Assert.Contains("Files handled: 1", output)
@@ -23,7 +23,7 @@ Public Class EckToTfwTests
         IO.File.WriteAllText(IO.Path.Combine(dir, "short.ECK"), "0 0 500000.0 5200000.0" & vbLf & "4000 0 501000.0 5200000.0" & vbLf & "4000 4000 501000.0 5199000.0")
         IO.File.WriteAllText(IO.Path.Combine(dir, "bad.ECK"), "0 0 500000.0 5200000.0" & vbLf & "4000 0 501000.0 5200000.0" & vbLf & "4000 4000 501000.0" & vbLf & "0 4000 500000.0 5199000.0")
         PickFiles(IO.Path.Combine(dir, "short.ECK"), IO.Path.Combine(dir, "bad.ECK"))
-        Dim output As String = CommandLine(Sub() Call New ActiveECKtoTFW().executeFunction(Bricscad.ApplicationServices.Application.DocumentManager.MdiActiveDocument))
+        Dim output As String = Run(New ActiveECKtoTFW(), Nothing)
 
         Assert.Contains("Sourcefile not valid (less than 4 lines): " & IO.Path.Combine(dir, "short.ECK"), output)
         Assert.Contains("Sourcefile not valid (error in line 2): " & IO.Path.Combine(dir, "bad.ECK"), output)
@@ -34,7 +34,7 @@ Public Class EckToTfwTests
     <Fact> Sub LicenceRefusesTheModuleItself()
         EckFolder()
         Dim result As Boolean = True
-        Dim output As String = CommandLine(Sub() result = New AcScriptObjects_GIS_ECKtoTFW().executeFunction(Bricscad.ApplicationServices.Application.DocumentManager.MdiActiveDocument))
+        Dim output As String = Run(New AcScriptObjects_GIS_ECKtoTFW(), result)
 
         Assert.False(result)
         Assert.Contains("Module not activated (CBox_Advanced/TORTERIOCBox).", output)

@@ -4,13 +4,6 @@ Imports TORTERIO.CBox
 
 Public Class ShpExportTests
 
-    Private Function Run(m As TORTERIO.CBox.BASE.CBoxBase, ByRef result As Boolean) As String
-        Dim res As Boolean
-        Dim output As String = CommandLine(Sub() res = m.executeFunction(Bricscad.ApplicationServices.Application.DocumentManager.MdiActiveDocument))
-        result = res
-        Return output
-    End Function
-
     Private Function Trees() As Bricscad.ApplicationServices.Document
         Dim doc = NewDrawing()
         Dim tree = DefineBlock(doc, "TREE", New AttributeDefinition With {.Tag = "SPECIES"})
@@ -97,12 +90,17 @@ Public Class ShpExportTests
         Return Poly(True, x, y, x + size, y, x + size, y + size, x, y + size)
     End Function
 
-    <Fact> Sub PolygonExportTakesAttributesFromCentroids()
-        Dim doc = NewDrawing()
+    ''' <summary>A 10 x 10 MPolygon at the origin with a 2 x 2 hole in its middle.</summary>
+    Private Function AddMPolygonWithHole(doc As Bricscad.ApplicationServices.Document, layer As String) As MPolygon
         Dim mp As New MPolygon
         mp.AppendLoopFromBoundary(Square(0, 0, 10), True, 0.01)
         mp.AppendLoopFromBoundary(Square(4, 4, 2), True, 0.01)
-        Add(doc, mp, "P")
+        Return Add(doc, mp, layer)
+    End Function
+
+    <Fact> Sub PolygonExportTakesAttributesFromCentroids()
+        Dim doc = NewDrawing()
+        AddMPolygonWithHole(doc, "P")
         Dim hch As New Hatch
         hch.AppendLoop(HatchLoopTypes.Default, New Point2dCollection From {New Point2d(20, 0), New Point2d(30, 0), New Point2d(30, 10), New Point2d(20, 10)}, New DoubleCollection From {0, 0, 0, 0})
         Add(doc, hch, "P")
@@ -123,10 +121,7 @@ Public Class ShpExportTests
 
     <Fact> Sub PolygonExportRules_HoleAndSameLayer()
         Dim doc = NewDrawing()
-        Dim mp As New MPolygon
-        mp.AppendLoopFromBoundary(Square(0, 0, 10), True, 0.01)
-        mp.AppendLoopFromBoundary(Square(4, 4, 2), True, 0.01)
-        Add(doc, mp, "P1")
+        AddMPolygonWithHole(doc, "P1")
         Add(doc, Square(20, 0, 10), "P2")
         Add(doc, New DBText With {.TextString = "in hole", .Position = Pt(5, 5)}, "P1")
         Add(doc, New DBText With {.TextString = "other layer", .Position = Pt(1, 1)}, "P2")

@@ -3,13 +3,6 @@ Imports Teigha.Geometry
 
 Public Class ShpImportTests
 
-    Private Function Run(m As TORTERIO.CBox.BASE.CBoxBase, ByRef result As Boolean) As String
-        Dim res As Boolean
-        Dim output As String = CommandLine(Sub() res = m.executeFunction(Bricscad.ApplicationServices.Application.DocumentManager.MdiActiveDocument))
-        result = res
-        Return output
-    End Function
-
     ''' <summary>A drawing Site.dwg with Site.SHP beside it holding the features.</summary>
     Private Function DrawingWithShp(ParamArray features As Tuple(Of NetTopologySuite.Geometries.Geometry, Object())()) As Bricscad.ApplicationServices.Document
         Dim doc = NewDrawing()

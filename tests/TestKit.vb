@@ -74,6 +74,14 @@ Public Module TestKit
         Return br
     End Function
 
+    ''' <summary>Runs the module on the active drawing and returns what it wrote to the command line.</summary>
+    Function Run(m As TORTERIO.CBox.BASE.CBoxBase, ByRef result As Boolean) As String
+        Dim res As Boolean
+        Dim output As String = CommandLine(Sub() res = m.executeFunction(Application.DocumentManager.MdiActiveDocument))
+        result = res
+        Return output
+    End Function
+
     ''' <summary>Runs the action and returns what it wrote to the command line.</summary>
     Function CommandLine(action As Action) As String
         Dim before As IO.TextWriter = Console.Out, sw As New IO.StringWriter

@@ -48,16 +48,15 @@ Namespace TORTERIO
 
         Private Shared ReadOnly pFactory As New GeometryFactory
         Private ReadOnly pName As String
-        Private ReadOnly pSubType As GisSubType
         Private ReadOnly pFields As New List(Of String)
         Private ReadOnly pRecords As New List(Of IFeature)
 
         Public ReadOnly Property GisGeomType As GisType
 
+        ''' <summary>A new empty dataset; the sub type (e.g. LN for lines) changes nothing in this replacement.</summary>
         Public Sub New(ByVal Name As String, ByVal GeomType As GisType, ByVal SubType As GisSubType)
             pName = Name
             GisGeomType = GeomType
-            pSubType = SubType
         End Sub
 
         Public ReadOnly Property Count As Integer

@@ -14,7 +14,10 @@ Namespace TORTERIO.TORTERIOTools
             All = 255
         End Enum
 
-        ''' <summary>Writes the text, and the exception's message when given, to the active drawing's command line.</summary>
+        ''' <summary>
+        ''' Writes the text, and the exception's message when given, to the active drawing's command line.
+        ''' Every type of message is written; Sender is taken for the callers and not used.
+        ''' </summary>
         Public Shared Sub MessageAdd2(ByVal MessageText As String, Optional ByVal Ex As Exception = Nothing, Optional ByVal MessageType As MsgTypes = MsgTypes.All, Optional ByVal ShowMsgBox As Boolean = False, Optional ByVal Sender As Object = Nothing)
             Dim msg As String = MessageText
             If Ex IsNot Nothing Then msg &= " " & Ex.Message
