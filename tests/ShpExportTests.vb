@@ -32,7 +32,11 @@ Public Class ShpExportTests
     <Fact> Sub PointExportOfAllTypesWithPrj()
         Dim doc = Trees()
         Dim ok As Boolean
-        Run(New ActiveShpExportPoint With {.GeomTypePoint = "INSERT,TEXT,POINT", .GeomLayerPoint = "A;B", .DestEpsgCode = 31256, .DestFileName = "points.shp"}, ok)
+        Dim m As New ActiveShpExportPoint With {.GeomTypePoint = "INSERT,TEXT,POINT", .GeomLayerPoint = "A;B", .DestEpsgCode = 31256}
+        ' A name without .SHP is warned about, kept, and exported with ".shp" appended.
+        AnswerDialog(Sub(f) ClickButton(f, "OK"))
+        m.DestFileName = "points"
+        Run(m, ok)
 
         Assert.True(ok)
         Dim features = ReadShp(IO.Path.Combine(Folder(doc), "points.shp"))
