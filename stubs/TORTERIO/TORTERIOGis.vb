@@ -152,10 +152,12 @@ Namespace TORTERIO
                         Return Nothing
                     End If
                     ' A ring inside an odd number of other rings is a hole of the ring just around it.
-                    Dim depth As Func(Of LinearRing, Integer) = Function(r) rings.Where(Function(o) o IsNot r AndAlso pFactory.CreatePolygon(o).Contains(r)).Count
+                    Dim depth As Integer() = rings.Select(Function(r As LinearRing) rings.Where(Function(o) o IsNot r AndAlso pFactory.CreatePolygon(o).Contains(r)).Count).ToArray
                     Dim polys As New List(Of Polygon)
-                    For Each shell As LinearRing In rings.Where(Function(r) depth(r) Mod 2 = 0)
-                        polys.Add(pFactory.CreatePolygon(shell, rings.Where(Function(r) depth(r) = depth(shell) + 1 AndAlso pFactory.CreatePolygon(shell).Contains(r)).ToArray))
+                    For s As Integer = 0 To rings.Count - 1
+                        If depth(s) Mod 2 = 1 Then Continue For
+                        Dim area As Polygon = pFactory.CreatePolygon(rings(s)), holeDepth As Integer = depth(s) + 1
+                        polys.Add(pFactory.CreatePolygon(rings(s), rings.Where(Function(r, i) depth(i) = holeDepth AndAlso area.Contains(r)).ToArray))
                     Next
                     If polys.Count = 1 Then Return polys(0)
                     Return pFactory.CreateMultiPolygon(polys.ToArray)
