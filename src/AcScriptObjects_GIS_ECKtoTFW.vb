@@ -213,12 +213,23 @@ Public Class AcScriptObjects_GIS_ECKtoTFW
                     ' tokens and shift the columns. Columns after the fourth are ignored.
                     Dim itemLine() As String = Split(lines(row), " ")
                     If itemLine.GetUpperBound(0) >= 3 Then
-                        pointsGis(row * 2) = CInt(itemLine(0))
-                        pointsGis(row * 2 + 1) = CInt(itemLine(1))
-                        ' A comma decimal mark is changed to a point before parsing, so files with
-                        ' either mark are read the same way.
-                        pointsCad(row * 2) = CDbl(itemLine(2).Replace(",", "."))
-                        pointsCad(row * 2 + 1) = CDbl(itemLine(3).Replace(",", "."))
+                        Try
+                            pointsGis(row * 2) = CInt(itemLine(0))
+                            pointsGis(row * 2 + 1) = CInt(itemLine(1))
+                            ' A comma decimal mark is changed to a point before parsing, so files with
+                            ' either mark are read the same way, whatever the current culture.
+                            pointsCad(row * 2) = Double.Parse(itemLine(2).Replace(",", "."), Globalization.CultureInfo.InvariantCulture)
+                            pointsCad(row * 2 + 1) = Double.Parse(itemLine(3).Replace(",", "."), Globalization.CultureInfo.InvariantCulture)
+                        Catch ex As Exception
+                            ' A column that is no number makes the row invalid, like a missing column.
+                            If (CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE")) Then
+                                MessageAdd2("Quelldatei nicht gültig (Fehler in Zeile " & row.ToString & "): " & SourceFileName, ex, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.Err, False, Nothing)
+                            Else
+                                MessageAdd2("Sourcefile not valid (error in line " & row.ToString & "): " & SourceFileName, ex, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.Err, False, Nothing)
+                            End If
+                            cancel = True
+                            Exit For
+                        End Try
                     Else
                         If (CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE")) Then
                             MessageAdd2("Quelldatei nicht gültig (Fehler in Zeile " & row.ToString & "): " & SourceFileName, Nothing, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.Err, False, Nothing)
@@ -263,7 +274,7 @@ Public Class AcScriptObjects_GIS_ECKtoTFW
                     Dim destFiles As String = Left(SourceFileName, SourceFileName.Length - 4) & ".tfw"
                     Try
                         ' Append is False, so an existing .tfw with the same name is replaced.
-                        My.Computer.FileSystem.WriteAllText(destFiles, dataStr, False, System.Text.Encoding.UTF7)
+                        My.Computer.FileSystem.WriteAllText(destFiles, dataStr, False, System.Text.Encoding.ASCII)
                     Catch ex As Exception
                         If (CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE")) Then
                             MessageAdd2("Zieldatei kann nicht geschrieben werden: " & destFiles, Nothing, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.Err, False, Nothing)

@@ -171,6 +171,9 @@ Public Class AcScriptObjects_GIS_ShpExport_Line
 
                     '-- get attribute objects (from attribute-layer)
                     Dim pLayersAttobj As String = pGeomLayerAttObj.Replace(";", ",")
+                    ' '-' means the attribute object sits on the layer of its line: the labels are
+                    ' selected with the line layer filter, and each line only takes one of its own layer.
+                    If pLayersAttobj = "-" Then pLayersAttobj = pLayersLine
                     Dim pSelSet2 As Bricscad.EditorInput.SelectionSet = Nothing
 
                     If pGeomTypeAttObj = "INSERT" Then
@@ -227,6 +230,7 @@ Public Class AcScriptObjects_GIS_ShpExport_Line
                         Dim pMinMidDist As Double = Double.MaxValue
 
                         For Each pLabel As myLabel In pLabels
+                            If pGeomLayerAttObj = "-" AndAlso pLabel.pEnt.Layer <> pLine.Layer Then Continue For
 
                             ' Passing False keeps the closest point on the curve itself rather
                             ' than on its extension, so a label beyond an end is measured to that
@@ -239,11 +243,11 @@ Public Class AcScriptObjects_GIS_ShpExport_Line
                             ' at all, so a line with no label nearby is exported without an
                             ' attribute source.
                             If pDist <= TORTERIOGisGlobals.Tolerance Then
-                                ' A label touching the start (parameter exactly 0) or the end
+                                ' A label touching the start (parameter exactly StartParam) or the end
                                 ' (within tolerance of EndParam) is kept apart from labels
                                 ' touching the interior, so a label sitting on a vertex shared
                                 ' with a neighbouring curve is only used as a fallback.
-                                If pParam = 0 OrElse Math.Abs(pParam - pClEndPnt) <= TORTERIOGisGlobals.Tolerance Then
+                                If pParam = pLine.StartParam OrElse Math.Abs(pParam - pClEndPnt) <= TORTERIOGisGlobals.Tolerance Then
                                     If pDist < pMinEndDist Then
                                         pMinEndLbl = pLabel
                                         pMinEndDist = pDist
@@ -262,11 +266,11 @@ Public Class AcScriptObjects_GIS_ShpExport_Line
 
                         '-- add to record-list
                         If pMinMidDist <= TORTERIOGisGlobals.Tolerance Then
-                            pDatasetLines.addRecord(pTrans, pLine, pMinMidLbl.pEnt, True, True, True, True)
+                            pDatasetLines.addRecord(pTrans, pLine, pMinMidLbl.pEnt, True, True, True, pGeomBlockExportTextValues)
                         ElseIf pMinEndDist <= TORTERIOGisGlobals.Tolerance Then
-                            pDatasetLines.addRecord(pTrans, pLine, pMinEndLbl.pEnt, True, True, True, True)
+                            pDatasetLines.addRecord(pTrans, pLine, pMinEndLbl.pEnt, True, True, True, pGeomBlockExportTextValues)
                         Else
-                            pDatasetLines.addRecord(pTrans, pLine, Nothing, True, True, True, True)
+                            pDatasetLines.addRecord(pTrans, pLine, Nothing, True, True, True, pGeomBlockExportTextValues)
                         End If
                     Next
                 End If

@@ -336,13 +336,13 @@ Imports Bricscad.EditorInput
                                     ' The check point is the insertion position for blocks and
                                     ' points. For texts it is the point returned by
                                     ' getTextPositionPoint2.
-                                    If (cntPt1.GetType.Equals(GetType(Teigha.DatabaseServices.BlockReference))) Then
+                                    If (TypeOf (cntPt1) Is Teigha.DatabaseServices.BlockReference) Then
                                         Dim cnt1 As BlockReference = cntPt1
                                         ptCheck = cnt1.Position
-                                    ElseIf (cntPt1.GetType.Equals(GetType(Teigha.DatabaseServices.DBText))) Then
+                                    ElseIf (TypeOf (cntPt1) Is Teigha.DatabaseServices.DBText) Then
                                         Dim cnt2 As DBText = cntPt1
                                         ptCheck = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.getTextPositionPoint2(cnt2)
-                                    ElseIf (cntPt1.GetType.Equals(GetType(Teigha.DatabaseServices.DBPoint))) Then
+                                    ElseIf (TypeOf (cntPt1) Is Teigha.DatabaseServices.DBPoint) Then
                                         Dim cnt3 As DBPoint = cntPt1
                                         ptCheck = cnt3.Position
                                     End If

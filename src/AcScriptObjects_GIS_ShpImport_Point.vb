@@ -23,8 +23,8 @@ Imports TORTERIO.TORTERIOTools.TORTERIOMessaging
     Private pGeomRotateStr As String = "0"
     Private pGeomSizeStr As String = "1"
     ''' <summary>
-    ''' Block scale is read from these X/Y/Z fields, and no property here exposes them. GeomSizeStr
-    ''' only feeds the text size.
+    ''' No property here exposes these X/Y/Z fields and they are not read: GeomSizeStr gives the
+    ''' text size and the block scale.
     ''' </summary>
     Private pGeomSizeStrX As String = "1"
     Private pGeomSizeStrY As String = "1"
@@ -220,9 +220,9 @@ Imports TORTERIO.TORTERIOTools.TORTERIOMessaging
                         Case "INSERT"
                             genericDispProps.DisplayPropertyItems(0).BlockUse = True
                             If Not String.IsNullOrEmpty(Me.pGeomBlockName) Then genericDispProps.DisplayPropertyItems(0).BlockName = Me.pGeomBlockName
-                            If Not String.IsNullOrEmpty(Me.pGeomSizeStrX) Then genericDispProps.DisplayPropertyItems(0).BlockScaleX = Me.pGeomSizeStrX
-                            If Not String.IsNullOrEmpty(Me.pGeomSizeStrY) Then genericDispProps.DisplayPropertyItems(0).BlockScaleY = Me.pGeomSizeStrY
-                            If Not String.IsNullOrEmpty(Me.pGeomSizeStrZ) Then genericDispProps.DisplayPropertyItems(0).BlockScaleZ = Me.pGeomSizeStrZ
+                            If Not String.IsNullOrEmpty(Me.pGeomSizeStr) Then genericDispProps.DisplayPropertyItems(0).BlockScaleX = Me.pGeomSizeStr
+                            If Not String.IsNullOrEmpty(Me.pGeomSizeStr) Then genericDispProps.DisplayPropertyItems(0).BlockScaleY = Me.pGeomSizeStr
+                            If Not String.IsNullOrEmpty(Me.pGeomSizeStr) Then genericDispProps.DisplayPropertyItems(0).BlockScaleZ = Me.pGeomSizeStr
                         Case "TEXT"
                             genericDispProps.DisplayPropertyItems(0).TextUse = True
                             ' Assigned even when empty, unlike the other settings, which keep the

@@ -251,9 +251,9 @@ Imports System.Reflection
                             ' Sizes and rotation stay strings so that <<FIELD>> placeholders
                             ' survive. An empty string keeps the default from the generic
                             ' properties.
-                            If Not String.IsNullOrEmpty(pCentroidSizeStrX) Then aDisplayprops.DisplayPropertyItems(0).BlockScaleX = pCentroidSizeStrX
-                            If Not String.IsNullOrEmpty(pCentroidSizeStrY) Then aDisplayprops.DisplayPropertyItems(0).BlockScaleY = pCentroidSizeStrY
-                            If Not String.IsNullOrEmpty(pCentroidSizeStrZ) Then aDisplayprops.DisplayPropertyItems(0).BlockScaleZ = pCentroidSizeStrZ
+                            If Not String.IsNullOrEmpty(pCentroidSizeStr) Then aDisplayprops.DisplayPropertyItems(0).BlockScaleX = pCentroidSizeStr
+                            If Not String.IsNullOrEmpty(pCentroidSizeStr) Then aDisplayprops.DisplayPropertyItems(0).BlockScaleY = pCentroidSizeStr
+                            If Not String.IsNullOrEmpty(pCentroidSizeStr) Then aDisplayprops.DisplayPropertyItems(0).BlockScaleZ = pCentroidSizeStr
                             ' Rotation is shared by the block and text centroid modes. Point
                             ' mode does not set it.
                             If Not String.IsNullOrEmpty(pCentroidRotateStr) Then aDisplayprops.DisplayPropertyItems(0).EntRotationDegree = pCentroidRotateStr
@@ -549,8 +549,8 @@ Imports System.Reflection
             Return pCentroidSizeStr
         End Get
         Set(ByVal Value As String)
-            ' Used only as the text height in TEXT mode. Block scales come from the separate
-            ' X/Y/Z fields, which have no property here and keep their "1" default.
+            ' The text height in TEXT mode and the block scale in INSERT mode. The separate
+            ' X/Y/Z fields have no property here and are not read.
             pCentroidSizeStr = Value.Trim
         End Set
     End Property

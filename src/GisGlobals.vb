@@ -153,7 +153,7 @@ Public Class GISGlobals
         ''' </summary>
         Public Overrides Function EditValue(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal provider As System.IServiceProvider, ByVal value As Object) As Object
             Dim retStr As String = ""
-            If FileSelectTypeEditor_SHP_OPEN.getFileName(value.ToString.Trim, retStr) = True Then
+            If FileSelectTypeEditor_SHP_OPEN.getFileName(Convert.ToString(value).Trim, retStr) = True Then
                 Return retStr
             Else
                 Return MyBase.EditValue(context, provider, value)

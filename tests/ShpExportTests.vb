@@ -75,7 +75,7 @@ Public Class ShpExportTests
         Assert.Equal(3, features(1).Geometry.NumPoints)
     End Sub
 
-    <Fact> Sub LineExportRules_FarLabelAndArcPoints()
+    <Fact> Sub LineExportRules_FarLabelArcPointsAndSameLayer()
         Dim doc = NewDrawing()
         Add(doc, New Arc With {.Center = Pt(0, 0), .Radius = 10, .StartAngle = 0, .EndAngle = Math.PI / 2}, "L")
         Add(doc, New DBText With {.TextString = "far", .Position = Pt(10.02, 0)}, "LBL")
@@ -88,6 +88,16 @@ Public Class ShpExportTests
         Assert.True(line.NumPoints > 2)
         Assert.All(line.Coordinates, Sub(c) Assert.Equal(10, Math.Sqrt(c.X ^ 2 + c.Y ^ 2), 6))
         Assert.Equal({10.0, 0.0, 0.0, 10.0}, {line.Coordinates.First.X, line.Coordinates.First.Y, Math.Round(line.Coordinates.Last.X, 9), line.Coordinates.Last.Y})
+
+        ' '-' takes the labels from the lines' layers, each line only its own layer's label.
+        doc = NewDrawing()
+        Add(doc, New Line(Pt(0, 0), Pt(10, 0)), "L1")
+        Add(doc, New Line(Pt(0, 5), Pt(10, 5)), "L2")
+        Add(doc, New DBText With {.TextString = "one", .Position = Pt(5, 0)}, "L1")
+        Add(doc, New DBText With {.TextString = "other layer", .Position = Pt(5, 5)}, "L1")
+        Add(doc, New DBText With {.TextString = "two", .Position = Pt(8, 5)}, "L2")
+        Run(New ActiveShpExportLine With {.GeomTypeLine = "LINE", .GeomLayerLine = "L*", .GeomTypeAttObj = "TEXT", .GeomLayerAttObj = "-"}, ok)
+        Assert.Equal({"one", "two"}, ReadShp(IO.Path.Combine(Folder(doc), "Site.SHP")).Select(Function(f) f.Attributes("TEXT")))
     End Sub
 
     Private Function Square(x As Double, y As Double, size As Double) As Polyline

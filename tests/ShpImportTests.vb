@@ -33,13 +33,14 @@ Public Class ShpImportTests
         Dim doc = Points()
         DefineBlock(doc, "TREE", New AttributeDefinition With {.Tag = "NAME", .TextString = "?"}, New AttributeDefinition With {.Tag = "HEIGHT", .TextString = "default"})
         Dim ok As Boolean
-        Run(New ActiveShpImportPoint With {.GeomType = "INSERT"}, ok)
+        Run(New ActiveShpImportPoint With {.GeomType = "INSERT", .GeomSizeStr = "<<H>>"}, ok)
         Run(New ActiveShpImportPoint With {.GeomType = "POINT", .GeomLayer = "PTS"}, ok)
 
         Assert.True(ok)
         Dim blocks = Entities(Of BlockReference)(doc)
         Assert.Equal({"TREE", "TREE"}, blocks.Select(Function(b) b.Name))
         Assert.Equal(Pt(10, 20), blocks(0).Position)
+        Assert.Equal({2.5, 1.5}, blocks.Select(Function(b) b.ScaleFactors.X))
         Dim atts = blocks(1).AttributeCollection.Cast(Of ObjectId).Select(Function(id) DirectCast(Obj(id), AttributeReference)).ToList
         Assert.Equal({"NAME=Elm", "HEIGHT=default"}, atts.Select(Function(a) a.Tag & "=" & a.TextString))
         Assert.Equal({"PTS", "PTS"}, Entities(Of DBPoint)(doc).Select(Function(p) p.Layer))
@@ -117,9 +118,9 @@ Public Class ShpImportTests
         Dim doc = Parcels()
         DefineBlock(doc, "MARK")
         Dim ok As Boolean
-        Run(New ActiveShpImportPolygon With {.GeomType = "HATCH", .CentroidType = "INSERT", .GeomBlockName = "MARK"}, ok)
+        Run(New ActiveShpImportPolygon With {.GeomType = "HATCH", .CentroidType = "INSERT", .GeomBlockName = "MARK", .CentroidSizeStr = "2"}, ok)
         Assert.Equal({2, 1}, Entities(Of Hatch)(doc).Select(Function(h) h.NumberOfLoops))
-        Assert.Equal(2, Entities(Of BlockReference)(doc).Count)
+        Assert.Equal({2.0, 2.0}, Entities(Of BlockReference)(doc).Select(Function(b) b.ScaleFactors.Y))
 
         doc = Parcels()
         Run(New ActiveShpImportPolygon With {.GeomType = "POLYLINE", .CentroidType = "POINT"}, ok)

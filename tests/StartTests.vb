@@ -131,6 +131,10 @@ Public Class StartTests
         PickFiles(file)
         Assert.True(GISGlobals.FileSelectTypeEditor_SHP_OPEN.getFileName("", picked))
         Assert.Equal(file, picked)
+
+        ' The grid opens the editor on a setting that has no value yet.
+        PickFiles(file)
+        Assert.Equal(file, New GISGlobals.FileSelectTypeEditor_SHP_OPEN().EditValue(Nothing, Nothing, Nothing))
     End Sub
 
 End Class

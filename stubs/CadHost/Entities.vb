@@ -32,6 +32,7 @@ Namespace Teigha.DatabaseServices
             End Get
         End Property
         ''' <summary>Parameter n is the n-th point of the path, fractions lie between.</summary>
+        Public ReadOnly Property StartParam As Double = 0
         Public ReadOnly Property EndParam As Double
             Get
                 Return Path().Count - 1
