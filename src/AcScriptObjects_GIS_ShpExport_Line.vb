@@ -223,7 +223,7 @@ Public Class AcScriptObjects_GIS_ShpExport_Line
                         Dim pHandle As String = Hex(pLine.Handle.Value)
 
                         '-- get closest point
-                        Dim pClEndPnt As Double = pLine.EndParam
+                        Dim pEndParam As Double = pLine.EndParam
                         Dim pMinEndLbl As myLabel = Nothing
                         Dim pMinEndDist As Double = Double.MaxValue
                         Dim pMinMidLbl As myLabel = Nothing
@@ -247,7 +247,7 @@ Public Class AcScriptObjects_GIS_ShpExport_Line
                                 ' (within tolerance of EndParam) is kept apart from labels
                                 ' touching the interior, so a label sitting on a vertex shared
                                 ' with a neighbouring curve is only used as a fallback.
-                                If pParam = pLine.StartParam OrElse Math.Abs(pParam - pClEndPnt) <= TORTERIOGisGlobals.Tolerance Then
+                                If pParam = pLine.StartParam OrElse Math.Abs(pParam - pEndParam) <= TORTERIOGisGlobals.Tolerance Then
                                     If pDist < pMinEndDist Then
                                         pMinEndLbl = pLabel
                                         pMinEndDist = pDist
@@ -603,25 +603,25 @@ Public Class AcScriptObjects_GIS_ShpExport_Line
         ''' </summary>
         Public Overloads Overrides Function ConvertFrom(context As System.ComponentModel.ITypeDescriptorContext, culture As System.Globalization.CultureInfo, ByVal value As Object) As Object
             Dim pFlagFound As Boolean = False
-            Dim pOldOut As String = ""
+            Dim pRetVal As String = ""
 
             For i As Integer = pGeomTypeVersionsToUse.GetLowerBound(0) To pGeomTypeVersionsToUse.GetUpperBound(0)
                 If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
                     If pGeomTypeVersionsToShowDE(i) = CStr(value) Then
-                        pOldOut = pGeomTypeVersionsToUse(i)
+                        pRetVal = pGeomTypeVersionsToUse(i)
                         pFlagFound = True
                         Exit For
                     End If
                 Else
                     If pGeomTypeVersionsToShowEN(i) = CStr(value) Then
-                        pOldOut = pGeomTypeVersionsToUse(i)
+                        pRetVal = pGeomTypeVersionsToUse(i)
                         pFlagFound = True
                         Exit For
                     End If
                 End If
             Next
 
-            Return pOldOut
+            Return pRetVal
         End Function
 
         ''' <summary>
@@ -629,15 +629,15 @@ Public Class AcScriptObjects_GIS_ShpExport_Line
         ''' </summary>
         Public Overloads Overrides Function ConvertTo(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal culture As System.Globalization.CultureInfo, ByVal value As Object, ByVal destinationType As System.Type) As Object
             Dim pFlagFound As Boolean = False
-            Dim pOldOut As String = ""
+            Dim pRetVal As String = ""
 
             For i As Integer = pGeomTypeVersionsToUse.GetLowerBound(0) To pGeomTypeVersionsToUse.GetUpperBound(0)
                 If pGeomTypeVersionsToUse(i) = value.ToString Then
 
                     If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
-                        pOldOut = pGeomTypeVersionsToShowDE(i)
+                        pRetVal = pGeomTypeVersionsToShowDE(i)
                     Else
-                        pOldOut = pGeomTypeVersionsToShowEN(i)
+                        pRetVal = pGeomTypeVersionsToShowEN(i)
                     End If
 
                     pFlagFound = True
@@ -645,7 +645,7 @@ Public Class AcScriptObjects_GIS_ShpExport_Line
                 End If
             Next
 
-            Return pOldOut
+            Return pRetVal
         End Function
     End Class
 #End Region
@@ -680,38 +680,38 @@ Public Class AcScriptObjects_GIS_ShpExport_Line
 
         Public Overloads Overrides Function ConvertFrom(context As System.ComponentModel.ITypeDescriptorContext, culture As System.Globalization.CultureInfo, ByVal value As Object) As Object
             Dim pFlagFound As Boolean = False
-            Dim pOldOut As String = ""
+            Dim pRetVal As String = ""
 
             For i As Integer = pGeomTypeVersionsToUse.GetLowerBound(0) To pGeomTypeVersionsToUse.GetUpperBound(0)
                 If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
                     If pGeomTypeVersionsToShowDE(i) = CStr(value) Then
-                        pOldOut = pGeomTypeVersionsToUse(i)
+                        pRetVal = pGeomTypeVersionsToUse(i)
                         pFlagFound = True
                         Exit For
                     End If
                 Else
                     If pGeomTypeVersionsToShowEN(i) = CStr(value) Then
-                        pOldOut = pGeomTypeVersionsToUse(i)
+                        pRetVal = pGeomTypeVersionsToUse(i)
                         pFlagFound = True
                         Exit For
                     End If
                 End If
             Next
 
-            Return pOldOut
+            Return pRetVal
         End Function
 
         Public Overloads Overrides Function ConvertTo(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal culture As System.Globalization.CultureInfo, ByVal value As Object, ByVal destinationType As System.Type) As Object
             Dim pFlagFound As Boolean = False
-            Dim pOldOut As String = ""
+            Dim pRetVal As String = ""
 
             For i As Integer = pGeomTypeVersionsToUse.GetLowerBound(0) To pGeomTypeVersionsToUse.GetUpperBound(0)
                 If pGeomTypeVersionsToUse(i) = value.ToString Then
 
                     If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
-                        pOldOut = pGeomTypeVersionsToShowDE(i)
+                        pRetVal = pGeomTypeVersionsToShowDE(i)
                     Else
-                        pOldOut = pGeomTypeVersionsToShowEN(i)
+                        pRetVal = pGeomTypeVersionsToShowEN(i)
                     End If
 
                     pFlagFound = True
@@ -719,7 +719,7 @@ Public Class AcScriptObjects_GIS_ShpExport_Line
                 End If
             Next
 
-            Return pOldOut
+            Return pRetVal
         End Function
     End Class
 #End Region
