@@ -145,13 +145,13 @@ Imports System.Drawing.Design
                 If pSelset Is Nothing = False Then
                     If pSelset.GetObjectIds.Length > 0 Then
                         ' Only ids that are valid and not erased reach addRecord.
-                        For Each KVP In pSelset.GetObjectIds
-                            If KVP.IsValid = True Then
-                                If KVP.IsErased = False Then
+                        For Each pObjId In pSelset.GetObjectIds
+                            If pObjId.IsValid = True Then
+                                If pObjId.IsErased = False Then
                                     ' The last argument carries the "Block - Export Text"
                                     ' setting, so text inside block definitions is exported
                                     ' only when it is switched on.
-                                    pGisDataset.addRecord(pTrans, KVP, True, True, True, pGeomBlockExportTextValues)
+                                    pGisDataset.addRecord(pTrans, pObjId, True, True, True, pGeomBlockExportTextValues)
                                 End If
                             End If
                         Next
