@@ -82,15 +82,15 @@ Imports Bricscad.EditorInput
     End Property
 
     Public Overrides Function AcScriptItemDescriptionsLong() As String
-        Dim strToDo As String = ""
+        Dim strDescription As String = ""
         If (BASE.CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE")) Then
-            strToDo = "Diese Funktion exportiert CAD-Daten aus Modellbereich in einen SHP-Datensatz (Polygon)."
-            strToDo &= vbNewLine & "Wenn Innenpunktobjekte angegeben werden, dann werden dessen Daten als attributive Information mit exportiert"
+            strDescription = "Diese Funktion exportiert CAD-Daten aus Modellbereich in einen SHP-Datensatz (Polygon)."
+            strDescription &= vbNewLine & "Wenn Innenpunktobjekte angegeben werden, dann werden dessen Daten als attributive Information mit exportiert"
         Else
-            strToDo = "This function exports CAD-objects from the modelspace to a SHP dataset (Polygon)."
-            strToDo &= vbNewLine & "If centroids are defined and found, then these data will be exported as attributes."
+            strDescription = "This function exports CAD-objects from the modelspace to a SHP dataset (Polygon)."
+            strDescription &= vbNewLine & "If centroids are defined and found, then these data will be exported as attributes."
         End If
-        Return strToDo
+        Return strDescription
     End Function
 
     Public Overrides ReadOnly Property ModuleLimitedToCompanies() As String
@@ -165,8 +165,7 @@ Imports Bricscad.EditorInput
                                                     TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Object 'REGION' not supported (yet).", Nothing, TORTERIOTools.TORTERIOMessaging.MsgTypes.FatalError, False, Nothing)
                                                 End If
                                             ElseIf (TypeOf (DbObj) Is Hatch) Then
-                                                Dim hch As Teigha.DatabaseServices.Hatch = DbObj
-                                                Dim GPoly As Teigha.DatabaseServices.MPolygon = TORTERIO.TORTERIOGisGeom.GisPolygon.hatchToMPolygon(hch)
+                                                Dim GPoly As Teigha.DatabaseServices.MPolygon = TORTERIO.TORTERIOGisGeom.GisPolygon.hatchToMPolygon(DbObj)
                                                 ' A hatch or curve that cannot be converted gives
                                                 ' Nothing and is dropped silently.
                                                 If (Not (GPoly Is Nothing)) Then
@@ -280,7 +279,7 @@ Imports Bricscad.EditorInput
                                 End If
                                 '
                                 If (Not (selCtrSet Is Nothing)) Then
-                                    If (CInt(selCtrSet.GetObjectIds.Length) > 0) Then
+                                    If (selCtrSet.GetObjectIds.Length > 0) Then
                                         For Each ObjId As ObjectId In selCtrSet.GetObjectIds
                                             If (ObjId.IsValid) Then
                                                 If Not (ObjId.IsErased) Then
@@ -619,16 +618,16 @@ Imports Bricscad.EditorInput
         If ((TrAct Is Nothing = False) AndAlso (BlRef Is Nothing = False)) Then
             ' Starting at Double.MinValue makes the first closed curve always win the first
             ' comparison, even one with zero area. Among equal areas the earlier curve is kept.
-            Dim fppLange As Double = Double.MinValue
+            Dim fppArea As Double = Double.MinValue
             Dim fppKante As Teigha.DatabaseServices.Curve = Nothing
             '
             Dim btrefL As Teigha.DatabaseServices.BlockTableRecord = TrAct.GetObject(BlRef.BlockTableRecord, Teigha.DatabaseServices.OpenMode.ForRead)
             For Each objId As Teigha.DatabaseServices.ObjectId In btrefL
                 Dim objKante As Teigha.DatabaseServices.Curve = TryCast(TrAct.GetObject(objId, Teigha.DatabaseServices.OpenMode.ForRead), Teigha.DatabaseServices.Curve)
                 If (objKante IsNot Nothing) AndAlso (objKante.Closed = True) Then
-                    If (objKante.Area > fppLange) Then
+                    If (objKante.Area > fppArea) Then
                         fppKante = objKante
-                        fppLange = objKante.Area
+                        fppArea = objKante.Area
                     End If
                 End If
             Next
@@ -643,11 +642,10 @@ Imports Bricscad.EditorInput
                 Dim polyL As New Teigha.DatabaseServices.Polyline()
                 Dim cntL As Integer = 0
                 For Each pt As Teigha.Geometry.Point3d In grpP
-                    Dim pp As Teigha.Geometry.Point3d = pt
                     ' Block-definition points are moved into drawing coordinates by the
                     ' reference's transform: insertion point, scale and rotation. Only X and Y are
                     ' kept for the 2D polyline.
-                    Dim pB As Teigha.Geometry.Point3d = pp.TransformBy(BlRef.BlockTransform)
+                    Dim pB As Teigha.Geometry.Point3d = pt.TransformBy(BlRef.BlockTransform)
                     polyL.AddVertexAt(cntL, New Teigha.Geometry.Point2d(pB.X, pB.Y), 0, 0, 0)
                     cntL += 1
                 Next
