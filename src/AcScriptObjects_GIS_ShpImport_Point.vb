@@ -121,13 +121,13 @@ Imports TORTERIO.TORTERIOTools.TORTERIOMessaging
         If Me.IsActivated(System.Reflection.Assembly.GetExecutingAssembly()) Then
 
             Dim fileNameToImportFrom As String = pSourceFileName
-            Dim tmpFramenameIsReady As Boolean = False
+            Dim tmpFilenameIsReady As Boolean = False
             If String.IsNullOrEmpty(fileNameToImportFrom) Then
-                ' A file picked in the dialog sets tmpFramenameIsReady. That skips the
+                ' A file picked in the dialog sets tmpFilenameIsReady. That skips the
                 ' convertFileName call and the extension and existence checks below, so only
                 ' configured names go through them.
                 If GISGlobals.FileSelectTypeEditor_SHP_OPEN.getFileName("", fileNameToImportFrom) Then
-                    tmpFramenameIsReady = True
+                    tmpFilenameIsReady = True
                 Else
                     If Me.LanguageCodeShort.ToUpper.StartsWith("DE") Then
                         TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Keine gültiger Dateiname angegeben ('" & fileNameToImportFrom & "').")
@@ -138,7 +138,7 @@ Imports TORTERIO.TORTERIOTools.TORTERIOMessaging
                 End If
             End If
             ' FileName defined: Do sanity check for FileName (check if this is allowed filetype (*.shp) and if file exists)
-            If actRes AndAlso tmpFramenameIsReady = False Then
+            If actRes AndAlso tmpFilenameIsReady = False Then
                 Try
                     ' The drawing database is passed so the configured name can be resolved
                     ' relative to the drawing. For example, <<DrawingName>>.SHP becomes the
