@@ -271,15 +271,15 @@ Public Class AcScriptObjects_GIS_ECKtoTFW
 
                     ' Drops the last four characters, the dot and a three-letter extension, so
                     ' "plan.ECK" becomes "plan.tfw".
-                    Dim destFiles As String = Left(SourceFileName, SourceFileName.Length - 4) & ".tfw"
+                    Dim destFileName As String = Left(SourceFileName, SourceFileName.Length - 4) & ".tfw"
                     Try
                         ' Append is False, so an existing .tfw with the same name is replaced.
-                        My.Computer.FileSystem.WriteAllText(destFiles, dataStr, False, System.Text.Encoding.ASCII)
+                        My.Computer.FileSystem.WriteAllText(destFileName, dataStr, False, System.Text.Encoding.ASCII)
                     Catch ex As Exception
                         If (CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE")) Then
-                            MessageAdd2("Zieldatei kann nicht geschrieben werden: " & destFiles, Nothing, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.Err, False, Nothing)
+                            MessageAdd2("Zieldatei kann nicht geschrieben werden: " & destFileName, Nothing, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.Err, False, Nothing)
                         Else
-                            MessageAdd2("Destinationfile can't be written: " & destFiles, Nothing, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.Err, False, Nothing)
+                            MessageAdd2("Destinationfile can't be written: " & destFileName, Nothing, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.Err, False, Nothing)
                         End If
                     End Try
                 End If
