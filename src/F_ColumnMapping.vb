@@ -105,16 +105,16 @@ Public Class F_ColumnMapping
             For Each oSourceCol As TORTERIOGisDataset.GisDataField In pSourceColumns
                 Dim sourcename As String = oSourceCol.FieldName
                 Dim di As Integer = DGV_ColumnMapping.Rows.Add({oSourceCol.FieldName})
-                Dim dccSourceCol As DataGridViewComboBoxCell = DirectCast(DGV_ColumnMapping.Item(1, di), DataGridViewComboBoxCell)
+                Dim dccDestCol As DataGridViewComboBoxCell = DirectCast(DGV_ColumnMapping.Item(1, di), DataGridViewComboBoxCell)
                 If Not (pColumnMapping Is Nothing) AndAlso pColumnMapping.ContainsKey(sourcename) Then
                     Dim destname As String = pColumnMapping.Item(sourcename)
                     ' Only the preselected value is listed so the cell can show it. The full
                     ' choice list is built in CellEnter.
-                    dccSourceCol.Items.Add(destname)
-                    dccSourceCol.Value = destname
+                    dccDestCol.Items.Add(destname)
+                    dccDestCol.Value = destname
                 Else
-                    dccSourceCol.Items.Add(ComboIgnoreItemStr)
-                    dccSourceCol.Value = ComboIgnoreItemStr
+                    dccDestCol.Items.Add(ComboIgnoreItemStr)
+                    dccDestCol.Value = ComboIgnoreItemStr
                 End If
             Next
         End If
@@ -133,17 +133,17 @@ Public Class F_ColumnMapping
             If Not (oDataset Is Nothing) Then
             Else
                 If CBoxBase.LanguageCodeShort.ToUpper().StartsWith("DE") Then
-                    TORTERIOMessaging.MessageAdd2("Fehler beim Einlesen der Shape-Datei ('" & FileName & "').", Nothing, 255, False, Nothing)
+                    TORTERIOMessaging.MessageAdd2("Fehler beim Einlesen der Shape-Datei ('" & FileName & "').", Nothing, TORTERIOMessaging.MsgTypes.All, False, Nothing)
                 Else
-                    TORTERIOMessaging.MessageAdd2("Error reading shape-file ('" & FileName & "').", Nothing, 255, False, Nothing)
+                    TORTERIOMessaging.MessageAdd2("Error reading shape-file ('" & FileName & "').", Nothing, TORTERIOMessaging.MsgTypes.All, False, Nothing)
                 End If
 
             End If
         Catch ex As Exception
             If CBoxBase.LanguageCodeShort.ToUpper().StartsWith("DE") Then
-                TORTERIOMessaging.MessageAdd2("Fehler beim Einlesen der Shape-Datei ('" & FileName & "').", ex, 255, False, Nothing)
+                TORTERIOMessaging.MessageAdd2("Fehler beim Einlesen der Shape-Datei ('" & FileName & "').", ex, TORTERIOMessaging.MsgTypes.All, False, Nothing)
             Else
-                TORTERIOMessaging.MessageAdd2("Error reading shape-file ('" & FileName & "').", ex, 255, False, Nothing)
+                TORTERIOMessaging.MessageAdd2("Error reading shape-file ('" & FileName & "').", ex, TORTERIOMessaging.MsgTypes.All, False, Nothing)
             End If
         End Try
         If Not (oDataset Is Nothing) Then
